@@ -119,7 +119,7 @@ Public Class Form1
         Dim N3L1, N3L2, N3L3, N3L4 As Long
 
         'Je recupère le nom du fichier appelant
-        Dim nom As String = e.Name
+        Dim nom As String = IO.Path.GetFileName(e.Name)
 
         'On vérifie s'il es utilisé par un autre processus (copy en cour)
         While FileInUse(chemin & "Hot Folder\" & nom) = True
