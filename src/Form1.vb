@@ -136,6 +136,8 @@ Public Class Form1
         srContenu = New StreamReader(chemin & "Hot Folder\" & nom)
         ' Stays empty when no "Serial no" line is found, and the row then starts with ";".
         Dim fic_cvs As String = "" 'Contiendra le numéro de série
+        ' Set once the row is written. A report that could not be read stays in Hot Folder.
+        Dim traite As Boolean = False
 
         'Variables pour le fichier CSV
         Dim BWSIZ1 As Long
@@ -657,6 +659,7 @@ Public Class Form1
             ' Block 3 fills the A3 columns and block 1 fills the A5 columns, following the header
             ' order. Fields are separated by ";" to match the header row.
             File.AppendAllText(chemin & "CSV\" & DateTime.Now.ToString("yyyyMMdd") & ".csv", fic_cvs & ";" & CLRSIZ3 & ";" & BWSIZ3 & ";" & CLRSIZ2 & ";" & BWSIZ2 & ";" & CLRSIZ1 & ";" & BWSIZ1 & vbCrLf)
+            traite = True
 
         Catch ee As Exception
             ' Any parse failure ends up here, such as a line without "+", too few tokens or a
@@ -668,9 +671,9 @@ Public Class Form1
         Finally
             srContenu.Close()
 
-            ' Finally still runs after the Exit Sub in the Catch, so the report is deleted whether
-            ' or not its row was written.
-            If File.Exists(chemin & "Hot Folder\" & nom) Then
+            ' Finally still runs after the Exit Sub in the Catch, so the report is deleted only
+            ' once its row was written.
+            If traite AndAlso File.Exists(chemin & "Hot Folder\" & nom) Then
                 File.Delete(chemin & "Hot Folder\" & nom)
             End If
 

@@ -106,6 +106,26 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub UnreadableReport_AddsNoRowAndStaysInHotFolder()
+        Start()
+        Dim lines = Report("BAD")
+        lines(1) = "Full Color    Size1      1.0      7      1.0"
+        File.WriteAllLines(Path.Combine(dossier, "bad.txt"), lines)
+        File.Move(Path.Combine(dossier, "bad.txt"), Path.Combine(dossier, "Hot Folder", "bad.txt"))
+        ' The error message box blocks the watcher until its OK is clicked.
+        Dim box As Form = Nothing
+        Dim limit = DateTime.Now.AddSeconds(20)
+        Do While box Is Nothing AndAlso DateTime.Now < limit
+            Threading.Thread.Sleep(100)
+            box = Application.OpenForms.OfType(Of Form).FirstOrDefault(Function(f) Not TypeOf f Is Form1)
+        Loop
+        box.Invoke(Sub() box.Close())
+        ' The watcher handles the next report only once it is done with this one.
+        Assert.Equal(2, Drop("a.txt", Report("AAA")).Length)
+        Assert.True(File.Exists(Path.Combine(dossier, "Hot Folder", "bad.txt")))
+    End Sub
+
+    <Fact>
     Public Sub ReportWithNoCounters_GivesZerosAndNoSerial()
         Start()
         Assert.Equal(";0;0;0;0;0;0", Drop("a.txt", New List(Of String) From {"nothing"}).Last())
