@@ -48,18 +48,25 @@ Public Class Form1Tests
         Return lines
     End Function
 
+    ''' <summary>Writes a report beside Hot Folder and moves it in whole, returning its path there.</summary>
+    Private Function Put(name As String, lines As List(Of String)) As String
+        Dim report = Path.Combine(dossier, "Hot Folder", name)
+        File.WriteAllLines(Path.Combine(dossier, name), lines)
+        File.Move(Path.Combine(dossier, name), report)
+        Return report
+    End Function
+
     ''' <summary>Moves a report into Hot Folder and waits until it is gone and the CSV has grown.</summary>
     Private Function Drop(name As String, lines As List(Of String)) As String()
         Dim csv = Path.Combine(dossier, "CSV")
         Dim rows = Directory.GetFiles(csv).Select(Function(c) File.ReadAllLines(c).Length).DefaultIfEmpty(1).First()
-        Dim report = Path.Combine(dossier, "Hot Folder", name)
-        File.WriteAllLines(Path.Combine(dossier, name), lines)
-        File.Move(Path.Combine(dossier, name), report)
+        Dim report = Put(name, lines)
         Dim limit = DateTime.Now.AddSeconds(20)
         Do While DateTime.Now < limit
             Dim files = Directory.GetFiles(csv)
-            If Not File.Exists(report) AndAlso files.Length = 1 AndAlso File.ReadAllLines(files(0)).Length > rows Then
-                Return File.ReadAllLines(files(0))
+            If Not File.Exists(report) AndAlso files.Length = 1 Then
+                Dim written = File.ReadAllLines(files(0))
+                If written.Length > rows Then Return written
             End If
             Threading.Thread.Sleep(100)
         Loop
@@ -110,8 +117,7 @@ Public Class Form1Tests
         Start()
         Dim lines = Report("BAD")
         lines(1) = "Full Color    Size1      1.0      7      1.0"
-        File.WriteAllLines(Path.Combine(dossier, "bad.txt"), lines)
-        File.Move(Path.Combine(dossier, "bad.txt"), Path.Combine(dossier, "Hot Folder", "bad.txt"))
+        Dim bad = Put("bad.txt", lines)
         ' The error message box blocks the watcher until its OK is clicked.
         Dim box As Form = Nothing
         Dim limit = DateTime.Now.AddSeconds(20)
@@ -122,7 +128,7 @@ Public Class Form1Tests
         box.Invoke(Sub() box.Close())
         ' The watcher handles the next report only once it is done with this one.
         Assert.Equal(2, Drop("a.txt", Report("AAA")).Length)
-        Assert.True(File.Exists(Path.Combine(dossier, "Hot Folder", "bad.txt")))
+        Assert.True(File.Exists(bad))
     End Sub
 
     <Fact>
