@@ -135,7 +135,7 @@ Public Class Form1
         'J'ouvre mon fichier Texte
         srContenu = New StreamReader(chemin & "Hot Folder\" & nom)
         ' Stays empty when no "Serial no" line is found, and the row then starts with ";".
-        Dim fic_cvs As String = "" 'Contiendra le numéro de série
+        Dim numero_serie As String = "" 'Contiendra le numéro de série
         ' Set once the row is written. A report that could not be read stays in Hot Folder.
         Dim traite As Boolean = False
 
@@ -626,7 +626,7 @@ Public Class Form1
                         ligne = ligne.Replace("   ", " ")
                         ligne = ligne.Replace("  ", " ")
                         Dim VALtab() As String = ligne.Split(CChar(sepchar.ToString))
-                        fic_cvs = VALtab(2)
+                        numero_serie = VALtab(2)
                     End If
 
                     'Curseur dans le fichier
@@ -658,7 +658,7 @@ Public Class Form1
 
             ' Block 3 fills the A3 columns and block 1 fills the A5 columns, following the header
             ' order. Fields are separated by ";" to match the header row.
-            File.AppendAllText(chemin & "CSV\" & DateTime.Now.ToString("yyyyMMdd") & ".csv", fic_cvs & ";" & CLRSIZ3 & ";" & BWSIZ3 & ";" & CLRSIZ2 & ";" & BWSIZ2 & ";" & CLRSIZ1 & ";" & BWSIZ1 & vbCrLf)
+            File.AppendAllText(chemin & "CSV\" & DateTime.Now.ToString("yyyyMMdd") & ".csv", numero_serie & ";" & CLRSIZ3 & ";" & BWSIZ3 & ";" & CLRSIZ2 & ";" & BWSIZ2 & ";" & CLRSIZ1 & ";" & BWSIZ1 & vbCrLf)
             traite = True
 
         Catch ee As Exception
