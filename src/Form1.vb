@@ -618,14 +618,13 @@ Public Class Form1
                     ElseIf InStr(ligne, "Serial no") Then
                         ' The serial number is the third space-separated token once the spaces are
                         ' collapsed. A leading space on the line would shift it.
-                        Dim sepchar As Char = " "
                         ligne = ligne.Replace("          ", " ")
                         ligne = ligne.Replace("         ", " ")
                         ligne = ligne.Replace("        ", " ")
                         ligne = ligne.Replace("    ", " ")
                         ligne = ligne.Replace("   ", " ")
                         ligne = ligne.Replace("  ", " ")
-                        Dim VALtab() As String = ligne.Split(CChar(sepchar.ToString))
+                        Dim VALtab() As String = ligne.Split(CChar(" "))
                         numero_serie = VALtab(2)
                     End If
 
